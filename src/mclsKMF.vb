@@ -281,7 +281,7 @@ Public Class mclsKMF
 
         'Function 終了
 
-        FncDM顧客_get = pblnResult
+        FncDM顧客_get = pfncRet
 
     End Function
 #End Region
@@ -1722,7 +1722,7 @@ Public Class mclsKMF
         Dim pfncRet As Boolean                              '戻り値
         Dim pstrSQL As String = ""                          'SQL作成域
         Dim pstrProcName As String  '処理   :実行プロシージャー名
-        Dim pblnResult As Boolean = True 'TRUE 取得OK
+        Dim pblnResult As Boolean = False 'TRUE 取得OK
 
         pstrProcName = mstrPGMID
         pfncRet = False
@@ -1943,7 +1943,7 @@ Public Class mclsKMF
         Dim pfncRet As Boolean                          '戻り値
         Dim pstrSQL As String = Nothing                 'SQL作成域
         Dim pstrProcName As String                      '処理   :実行プロシージャー名
-        Dim pblnResult As Boolean = True 'TRUE 取得OK
+        Dim pblnResult As Boolean = False 'TRUE 取得OK
 
         pstrProcName = mstrPGMID
         pfncRet = False
@@ -3404,7 +3404,7 @@ Public Class mclsKMF
 
                 '有効期限更新ある場合
                 If 0 < intYUKODATE Then
-                    pstrSQL = pstrSQL & String.Format(",YUKODATE={0}", intYUKODATE)
+                    pstrSQL = pstrSQL & String.Format(If(FDR_KMF28, ",", "") & "YUKODATE={0}", intYUKODATE)
                 End If
 
                 'ポイント顧客でなく、有効期限更新がない場合は処理を終了
