@@ -1,8 +1,8 @@
 ' Stand-in for Oracle's client (System.Data.OracleClient) and the Oracle server: a bind variable.
 
 Public Enum OracleType
-    Number = 13
-    VarChar = 22
+    Number
+    VarChar
 End Enum
 
 Public Class OracleParameter

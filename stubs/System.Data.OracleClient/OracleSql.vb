@@ -30,16 +30,15 @@ Friend Module OracleSql
         Return obj Is Nothing OrElse IsDBNull(obj) OrElse (TypeOf obj Is String AndAlso CStr(obj) = "")
     End Function
 
-    ''' <summary>DECODE(式, 検索1, 結果1, ... [, 既定値])。NULL 同士は一致する。</summary>
+    ''' <summary>
+    ''' DECODE(式, 検索1, 結果1, ... [, 既定値])。検索1 の型（数値か文字列）で比べ、NULL 同士は一致する。
+    ''' </summary>
     Private Function fncDecode(ByVal args As Object()) As Object
         For ii As Integer = 1 To args.Length - 2 Step 2
-            If fncNull(args(0)) AndAlso fncNull(args(ii)) Then Return args(ii + 1)
-            If Not fncNull(args(0)) AndAlso Not fncNull(args(ii)) Then
-                If IsNumeric(args(0)) AndAlso IsNumeric(args(ii)) Then
-                    If CDec(args(0)) = CDec(args(ii)) Then Return args(ii + 1)
-                ElseIf CStr(args(0)) = CStr(args(ii)) Then
-                    Return args(ii + 1)
-                End If
+            If fncNull(args(0)) OrElse fncNull(args(ii)) Then
+                If fncNull(args(0)) AndAlso fncNull(args(ii)) Then Return args(ii + 1)
+            ElseIf If(TypeOf args(1) Is String, CStr(args(0)) = CStr(args(ii)), CDec(args(0)) = CDec(args(ii))) Then
+                Return args(ii + 1)
             End If
         Next
         If args.Length Mod 2 = 0 Then Return args(args.Length - 1)
