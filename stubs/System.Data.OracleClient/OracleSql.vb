@@ -5,8 +5,8 @@ Imports Microsoft.Data.Sqlite
 
 Friend Module OracleSql
 
-    Private ReadOnly mstr比較演算子() As String = {"=", "<>", "!=", "<", ">", "<=", ">="}
-    Private ReadOnly mstr句の終り() As String = {"GROUP", "ORDER", "HAVING", "UNION", "MINUS", "INTERSECT"}
+    Private ReadOnly mstr比較演算子() As String = {"=", "<>", "<", ">", "<=", ">="}
+    Private ReadOnly mstr句の終り() As String = {"GROUP", "ORDER", "HAVING", "UNION"}
 
     '***********************************************************************************************
     'サーバー側の関数と辞書ビューを接続に登録
@@ -106,7 +106,7 @@ Friend Module OracleSql
                 ii = strSQL.IndexOf(vbLf, jj)
                 If ii < 0 Then ii = strSQL.Length
                 Continue Do
-            ElseIf chr = "'"c OrElse chr = """"c Then
+            ElseIf chr = "'"c Then
                 jj = strSQL.IndexOf(chr, jj) + 1
                 Do While jj > 0 AndAlso jj < strSQL.Length AndAlso strSQL(jj) = chr
                     jj = strSQL.IndexOf(chr, jj + 1) + 1
@@ -120,7 +120,7 @@ Friend Module OracleSql
                 Do While jj < strSQL.Length AndAlso (Char.IsLetterOrDigit(strSQL(jj)) OrElse "_$#".Contains(strSQL(jj)))
                     jj += 1
                 Loop
-            ElseIf jj < strSQL.Length AndAlso "<>!|".Contains(chr) AndAlso "=>|".Contains(strSQL(jj)) Then
+            ElseIf jj < strSQL.Length AndAlso "<>".Contains(chr) AndAlso "=>".Contains(strSQL(jj)) Then
                 jj += 1
             End If
             lst.Add(strSQL.Substring(ii, jj - ii))
