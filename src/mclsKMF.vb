@@ -247,7 +247,7 @@ Public Class mclsKMF
         pstrSQL = pstrSQL & " FROM KMF "
         pstrSQL = pstrSQL & " WHERE "
         pstrSQL = pstrSQL & "       KAISYA  = " & mudtKMF(0).mintKAISYA
-        pstrSQL = pstrSQL & "    AND CCD     = " & mudtKMF(0).mlngCD
+        pstrSQL = pstrSQL & "    AND CD      = " & mudtKMF(0).mlngCD
         pstrSQL = pstrSQL & "    AND DELDATE = 0 "
         pstrSQL = pstrSQL & "    ORDER BY CCD DESC  "
         'SQL実行

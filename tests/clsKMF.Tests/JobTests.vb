@@ -52,6 +52,8 @@ Public Class JobTests
         Assert.True(objKMF.fnc顧客_get2())
         Assert.Equal(10, objKMF.mudtKMF(0).mlngCD)
         Assert.Equal("新姓", objKMF.mudtKMF(0).mstrNM)
+        objKMF.mudtKMF(0).mlngCCD = 99
+        Assert.False(objKMF.fnc顧客_get2())
 
         objKMF.mudtKMF(0).mlngCCD = 0
         Assert.True(objKMF.fnc顧客_get_new_ccd_data())

@@ -91,15 +91,17 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub J02_DM項目の読込は削除済みの行だけならFalse()
+    Public Sub J02_DM項目の読込は顧客コードの最新の有効行_削除済みの行だけならFalse()
         Dim objKMF As mclsKMF = fncKMF作成()
-        psbKMF追加(objKMF, "CD", 20, "CCD", 20, "NM", "別人", "ADDR1", "東京都", "DMFLG", 1, "TANTO", 4)
+        psbKMF追加(objKMF, "CD", 20, "CCD", 20, "NM", "旧姓", "DELDATE", 20240101)
+        psbKMF追加(objKMF, "CD", 20, "CCD", 21, "NM", "別人", "ADDR1", "東京都", "DMFLG", 1, "TANTO", 4)
         psbKMF追加(objKMF, "CD", 40, "CCD", 40, "NM", "削除", "DELDATE", 20240101)
 
         objKMF.mudtKMF(0).mlngCD = 40
         Assert.False(objKMF.FncDM顧客_get())
         objKMF.mudtKMF(0).mlngCD = 20
         Assert.True(objKMF.FncDM顧客_get())
+        Assert.Equal(21, objKMF.mudtKMF(0).mlngCCD)
         Assert.Equal("別人", objKMF.mudtKMF(0).mstrNM)
         Assert.Equal("東京都", objKMF.mudtKMF(0).mstrADDR1)
         Assert.Equal(1, objKMF.mudtKMF(0).mintDMFLG)
