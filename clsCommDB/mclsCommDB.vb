@@ -43,9 +43,14 @@ Public Class mclsCommDB
     End Sub
 #End Region
 
+#Region "■■■ Metod Name    fncERR行                    "
+    '***********************************************************************************************
+    'エラーログの１行（改行は空白に）
+    '***********************************************************************************************
     Private Function fncERR行(ByVal strPGMID As String, ByVal strSQL As String) As String
         Return "ERR " & strPGMID & " SQL:" & Replace(Replace(strSQL, vbCr, " "), vbLf, " ")
     End Function
+#End Region
 
 #Region "■■■ Metod Name    pfcGetSysdate                    "
     '***********************************************************************************************

@@ -70,8 +70,11 @@ Public Class mclsSKMF
     End Sub
 #End Region
 
+#Region "■■■ Metod Name    Sub顧客パラメータ設定                    "
+    '***********************************************************************************************
+    '会社コードと顧客コードをバインド変数として設定
+    '***********************************************************************************************
     Private Sub Sub顧客パラメータ設定()
-        '会社コードと顧客コードをバインド変数として設定
         mcmdMate.Parameters.Clear()
         Dim prmKaisya As New OracleParameter("KAISYA", OracleType.Number)
         prmKaisya.Value = mintKaisya
@@ -80,5 +83,6 @@ Public Class mclsSKMF
         prmCD.Value = mlngCD
         mcmdMate.Parameters.Add(prmCD)
     End Sub
+#End Region
 
 End Class
