@@ -225,11 +225,8 @@ Public Class mclsKMF
         '--------------------------------------------------
         Dim pfncRet As Boolean                              '戻り値
         Dim pstrSQL As String = ""                          'SQL作成域
-        Dim pstrProcName As String  '処理   :実行プロシージャー名
-        Dim pblnResult As Boolean = True 'TRUE 取得OK
 
 
-        pstrProcName = mstrPGMID
         pfncRet = False
 
         pstrSQL = " SELECT "
@@ -369,11 +366,8 @@ Public Class mclsKMF
         '--------------------------------------------------
         Dim pfncRet As Boolean                              '戻り値
         Dim pstrSQL As String = ""                          'SQL作成域
-        Dim pstrProcName As String  '処理   :実行プロシージャー名
-        Dim pblnResult As Boolean = True 'TRUE 取得OK
 
 
-        pstrProcName = mstrPGMID
         pfncRet = False
 
         pstrSQL = " SELECT "
@@ -420,11 +414,8 @@ Public Class mclsKMF
         '--------------------------------------------------
         Dim pfncRet As Boolean                              '戻り値
         Dim pstrSQL As String = ""                          'SQL作成域
-        Dim pstrProcName As String  '処理   :実行プロシージャー名
-        Dim pblnResult As Boolean = True 'TRUE 取得OK
 
 
-        pstrProcName = mstrPGMID
         pfncRet = False
 
         pstrSQL = " SELECT "
@@ -1560,9 +1551,7 @@ Public Class mclsKMF
         '--------------------------------------------------
         Dim pfncRet As Boolean                              '戻り値
         Dim pstrSQL As String = ""                          'SQL作成域
-        Dim pstrProcName As String  '処理   :実行プロシージャー名
 
-        pstrProcName = mstrPGMID
         pfncRet = False
 
         'SQL文作成
@@ -1613,9 +1602,7 @@ Public Class mclsKMF
         '--------------------------------------------------
         Dim pfncRet As Boolean                              '戻り値
         Dim pstrSQL As String = ""                          'SQL作成域
-        Dim pstrProcName As String  '処理   :実行プロシージャー名
 
-        pstrProcName = mstrPGMID
         pfncRet = False
 
         'SQL文作成
@@ -1674,9 +1661,7 @@ Public Class mclsKMF
         '--------------------------------------------------
         Dim pfncRet As Boolean                              '戻り値
         Dim pstrSQL As String = Nothing                     'SQL作成域
-        Dim pstrProcName As String  '処理   :実行プロシージャー名
 
-        pstrProcName = mstrPGMID
         pfncRet = False
 
         'SQL文作成
@@ -1721,10 +1706,8 @@ Public Class mclsKMF
         '--------------------------------------------------
         Dim pfncRet As Boolean                              '戻り値
         Dim pstrSQL As String = ""                          'SQL作成域
-        Dim pstrProcName As String  '処理   :実行プロシージャー名
         Dim pblnResult As Boolean = False 'TRUE 取得OK
 
-        pstrProcName = mstrPGMID
         pfncRet = False
 
         'ADD 2011/04/01
@@ -1942,10 +1925,8 @@ Public Class mclsKMF
         '--------------------------------------------------
         Dim pfncRet As Boolean                          '戻り値
         Dim pstrSQL As String = Nothing                 'SQL作成域
-        Dim pstrProcName As String                      '処理   :実行プロシージャー名
         Dim pblnResult As Boolean = False 'TRUE 取得OK
 
-        pstrProcName = mstrPGMID
         pfncRet = False
 
         'ADD 2011/04/01
@@ -2505,9 +2486,7 @@ Public Class mclsKMF
         '--------------------------------------------------
         Dim pfncRet As Boolean                              '戻り値
         Dim pstrSQL As String = ""                          'SQL作成域
-        Dim pstrProcName As String  '処理   :実行プロシージャー名
 
-        pstrProcName = mstrPGMID
         pfncRet = False
 
         'ADD 2011/04/01
@@ -3015,11 +2994,8 @@ Public Class mclsKMF
         '   引数      :strSQL As String　：　文字列   ：SELECT    SQL
         '***********************************************************************************************
         Dim pfncRet As Boolean
-        Dim GKMCounter As Integer
         '---------------------------------------
         Dim dr As OracleDataReader
-        Dim pcolDATA As New ArrayList
-        GKMCounter = 0
 
         'Connectionオブジェクト作成
 
@@ -3067,7 +3043,6 @@ Public Class mclsKMF
         mtrnOracle = mcnnMate.BeginTransaction()
 
         Dim pfncRet As Boolean                    'ADD 2008/11/17
-        Dim intRec As Integer
 
         Try
             'CommandText設定
@@ -3086,7 +3061,7 @@ Public Class mclsKMF
 
 
             ' クエリ実行 
-            intRec = mcmdMate.ExecuteNonQuery
+            mcmdMate.ExecuteNonQuery()
 
             ' The commit happens before the log line, so a logging error after this point rolls
             ' back an already committed transaction and the data change stays.
@@ -3125,7 +3100,6 @@ Public Class mclsKMF
 
         'Connectionオブジェクト作成
         Dim pfncRet As Boolean
-        Dim pintRec As Integer
 
         Try
 
@@ -3139,7 +3113,7 @@ Public Class mclsKMF
 
             ' The affected-row count is discarded, so an UPDATE or DELETE that matches no row
             ' still counts as success.
-            pintRec = mcmdMate.ExecuteNonQuery
+            mcmdMate.ExecuteNonQuery()
 
             pfncRet = True
 
@@ -3673,7 +3647,6 @@ Public Class mclsKMF
     Private Function FncSql_write_Exec取引更新(ByVal strSQL As String) As Boolean
         '顧客更新
         Dim pfncRet As Boolean
-        Dim pintRec As Integer
 
         Try
 
@@ -3686,7 +3659,7 @@ Public Class mclsKMF
             'Mod 2010/06/25
             mcmdMate.Transaction = mtrnOracle
 
-            pintRec = mcmdMate.ExecuteNonQuery
+            mcmdMate.ExecuteNonQuery()
 
             pfncRet = True
 
