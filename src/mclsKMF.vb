@@ -3358,14 +3358,14 @@ Public Class mclsKMF
                 pstrSQL = pstrSQL & String.Format("UDATE={0}", intDate)
 
             Case 28
-                Dim FDR_KMF28 As Boolean                    '[V5改造]
+                Dim pblnPoint顧客 As Boolean                    '[V5改造]
 
                 ' This query runs on the shared reader and inside mtrnOracle. IsPointCustomer
                 ' closes the reader before control returns here.
-                FDR_KMF28 = IsPointCustomer(int会社, lngCCD, intDate)
+                pblnPoint顧客 = IsPointCustomer(int会社, lngCCD, intDate)
 
                 'ポイント顧客である場合
-                If FDR_KMF28 = True Then
+                If pblnPoint顧客 = True Then
 
                     pstrSQL = pstrSQL & String.Format("PDATE={0},PTIME={1}", intDate, intUTime)
 
@@ -3378,11 +3378,11 @@ Public Class mclsKMF
 
                 '有効期限更新ある場合
                 If 0 < intYUKODATE Then
-                    pstrSQL = pstrSQL & String.Format(If(FDR_KMF28, ",", "") & "YUKODATE={0}", intYUKODATE)
+                    pstrSQL = pstrSQL & String.Format(If(pblnPoint顧客, ",", "") & "YUKODATE={0}", intYUKODATE)
                 End If
 
                 'ポイント顧客でなく、有効期限更新がない場合は処理を終了
-                If FDR_KMF28 = False And intYUKODATE <= 0 Then
+                If pblnPoint顧客 = False And intYUKODATE <= 0 Then
                     Return True
                 End If
 
@@ -3589,53 +3589,53 @@ Public Class mclsKMF
         ' The L suffix makes the product Long. An 8-digit yyyyMMdd date times 1,000,000 is 14
         ' digits, far above the Integer limit of 2,147,483,647, so Integer arithmetic would
         ' overflow before the time is added.
-        Dim YUM_DATETIME As Long = intDate * 1000000L + intUTime                '比較用日付時刻
-        Dim Str_YUMSql As String
+        Dim plng比較日時 As Long = intDate * 1000000L + intUTime                '比較用日付時刻
+        Dim pstrSQL As String
         Dim I As Integer = 0
 
 
-        Str_YUMSql = ""
-        Str_YUMSql = Str_YUMSql & " UPDATE  KMF  SET "
+        pstrSQL = ""
+        pstrSQL = pstrSQL & " UPDATE  KMF  SET "
         Select Case intDKubn
             Case 0 '売上
-                Str_YUMSql = Str_YUMSql & "  UDATE = " & intDate
+                pstrSQL = pstrSQL & "  UDATE = " & intDate
             Case 28 'ポイント更新
-                Str_YUMSql = Str_YUMSql & "  PDATE = " & intDate
-                Str_YUMSql = Str_YUMSql & " ,PTIME = " & intUTime
+                pstrSQL = pstrSQL & "  PDATE = " & intDate
+                pstrSQL = pstrSQL & " ,PTIME = " & intUTime
                 ' POINT is left out when the caller passed a negative system time. PDATE and PTIME
                 ' are still stamped.
                 If Me.mblnPoint更新禁止 = False Then        '[V5改造]
-                    Str_YUMSql = Str_YUMSql & " ,POINT = " & intPOINT
+                    pstrSQL = pstrSQL & " ,POINT = " & intPOINT
                 End If
                 If 0 < intYUKODATE Then
-                    Str_YUMSql = Str_YUMSql & " ,YUKODATE = " & intYUKODATE    'Add 20150522
+                    pstrSQL = pstrSQL & " ,YUKODATE = " & intYUKODATE    'Add 20150522
                 End If
 
         End Select
 
-        Str_YUMSql = Str_YUMSql & " ,HENDATE = " & mudtKMF(I).mintHENDATE
-        Str_YUMSql = Str_YUMSql & " ,KOSDATE = " & mudtKMF(I).mintKOSDATE
-        Str_YUMSql = Str_YUMSql & " ,KOSTIME = " & mudtKMF(I).mintKOSTIME
+        pstrSQL = pstrSQL & " ,HENDATE = " & mudtKMF(I).mintHENDATE
+        pstrSQL = pstrSQL & " ,KOSDATE = " & mudtKMF(I).mintKOSDATE
+        pstrSQL = pstrSQL & " ,KOSTIME = " & mudtKMF(I).mintKOSTIME
 
-        Str_YUMSql = Str_YUMSql & "  WHERE "
+        pstrSQL = pstrSQL & "  WHERE "
         ' Unlike the other overload, the WHERE also requires CD to match, so a CCD that belongs to
         ' another customer code updates nothing.
-        Str_YUMSql = Str_YUMSql & "        KAISYA = " & mudtKMF(I).mintKAISYA
-        Str_YUMSql = Str_YUMSql & "    AND CD     = " & mudtKMF(I).mlngCD
-        Str_YUMSql = Str_YUMSql & "    AND CCD    = " & mudtKMF(I).mlngCCD
+        pstrSQL = pstrSQL & "        KAISYA = " & mudtKMF(I).mintKAISYA
+        pstrSQL = pstrSQL & "    AND CD     = " & mudtKMF(I).mlngCD
+        pstrSQL = pstrSQL & "    AND CCD    = " & mudtKMF(I).mlngCCD
         Select Case intDKubn
             Case 0 '売上
                 ' UDATE only moves forward. A sale dated the same day as, or earlier than, the
                 ' stored UDATE changes nothing and still returns True.
-                Str_YUMSql = Str_YUMSql & " AND UDATE < " & intDate
+                pstrSQL = pstrSQL & " AND UDATE < " & intDate
             Case 28 'ポイント更新
                 ' This is the same forward-only rule as in the other overload. PDATE and PTIME
                 ' must both be non-null for the comparison to hold. A stamp equal to the stored
                 ' one leaves the row untouched.
-                Str_YUMSql = Str_YUMSql & " AND PDATE * 1000000 + PTIME < " & YUM_DATETIME
+                pstrSQL = pstrSQL & " AND PDATE * 1000000 + PTIME < " & plng比較日時
         End Select
 
-        pfncRet = FncSql_write_Exec取引更新(Str_YUMSql)
+        pfncRet = FncSql_write_Exec取引更新(pstrSQL)
 
         Fnc取引更新 = pfncRet
     End Function
